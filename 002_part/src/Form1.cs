@@ -1,0 +1,169 @@
+using System;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.Drawing;
+using System.Net;
+using System.Net.Sockets;
+using System.Runtime.CompilerServices;
+using System.Text;
+using System.Windows.Forms;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+
+namespace 发送广播
+{
+	public class Form1 : Form
+	{
+		[AccessedThroughProperty("Button1")]
+		private Button _Button1;
+
+		[AccessedThroughProperty("TextBox1")]
+		private TextBox _TextBox1;
+
+		[STAThread]
+		public static void Main()
+		{
+			Application.Run(new Form1());
+		}
+
+		public Form1()
+		{
+			InitializeComponent();
+		}
+
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing && components != null)
+			{
+				components.Dispose();
+			}
+			base.Dispose(disposing);
+		}
+
+		internal virtual TextBox TextBox1
+		{
+			get
+			{
+				return _TextBox1;
+			}
+			[MethodImpl(MethodImplOptions.Synchronized)]
+			set
+			{
+				if (_TextBox1 != null)
+				{
+				}
+				_TextBox1 = value;
+				if (_TextBox1 != null)
+				{
+				}
+			}
+		}
+
+		internal virtual Button Button1
+		{
+			get
+			{
+				return _Button1;
+			}
+			[MethodImpl(MethodImplOptions.Synchronized)]
+			set
+			{
+				if (_Button1 != null)
+				{
+					_Button1.Click -= Button1_Click;
+				}
+
+				_Button1 = value;
+				if (_Button1 != null)
+				{
+					_Button1.Click += Button1_Click;
+				}
+			}
+		}
+
+		//Required by the Windows Form Designer
+		private IContainer components;
+
+		//NOTE: The following procedure is required by the Windows Form Designer
+		//It can be modified using the Windows Form Designer.  
+		//Do not modify it using the code editor.
+		[DebuggerStepThrough()]
+		private void InitializeComponent()
+		{
+			TextBox1 = new TextBox();
+			Button1 = new Button();
+			SuspendLayout();
+			//'TextBox1
+			//
+			TextBox1.AutoSize = false;
+			TextBox1.Location = new Point(16, 8);
+			TextBox1.Name = "TextBox1";
+			TextBox1.Size = new Size(264, 168);
+			TextBox1.TabIndex = 0;
+			TextBox1.Text = "";
+			//
+			//Button1
+			//
+			Button1.Location = new Point(104, 192);
+			Button1.Name = "Button1";
+			Button1.Size = new Size(80, 32);
+			Button1.TabIndex = 1;
+			Button1.Text = "发送广播";
+			//
+			//Form1
+			//
+			AutoScaleBaseSize = new Size(5, 13);
+			ClientSize = new Size(292, 238);
+			Controls.Add(Button1);
+			Controls.Add(TextBox1);
+			Name = "Form1";
+			Text = "发送广播";
+			ResumeLayout(false);
+		}
+
+		private void Button1_Click(object sender, EventArgs e)
+		{
+			byte[] sendBytes = new byte[201];
+			int intPort = 8080;
+			int intReceivePort = 3128;
+
+			IPAddress ipaddress = IPAddress.Parse("203.0.113.81");
+			IPEndPoint iep1 = new IPEndPoint(ipaddress, intPort);
+			IPEndPoint iep2 = new IPEndPoint(ipaddress, intReceivePort);
+
+			// Binds the receiving socket to local port 3128 on this address; the constructor
+			// throws if the address is not local or the port is in use, and that throw happens
+			// before the try block.
+			UdpClient udpc = new UdpClient(iep2);
+			UdpClient udpsend = new UdpClient(iep1);
+
+			try
+			{
+				// ASCII encoding turns every non-ASCII character into '?', so Chinese text does
+				// not arrive as typed. The 201-byte buffer is replaced here, so it places no limit
+				// on length.
+				sendBytes = Encoding.ASCII.GetBytes(TextBox1.Text.ToUpper());
+
+				// Sends to iep2, the port this form itself listens on.
+				udpsend.Send(sendBytes, sendBytes.Length, iep2);
+				// Blocks the UI thread until any datagram arrives on port 3128, and the form stays
+				// frozen with no timeout. The reply is discarded, and iep1 is overwritten with the
+				// sender's endpoint.
+				udpc.Receive(ref iep1);
+				Interaction.MsgBox("发送成功！消息：\r\n" + TextBox1.Text, MsgBoxStyle.OkOnly, null);
+
+			}
+			catch(Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception exception = ex;
+				Interaction.MsgBox("发送错误!", MsgBoxStyle.OkOnly, null);
+				ProjectData.ClearProjectError();
+			}
+
+			// Both sockets are released even after a failure caught above.
+			udpsend.Close();
+			udpc.Close();
+		}
+	}
+}
