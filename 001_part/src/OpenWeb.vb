@@ -80,9 +80,9 @@ Public Class OpenWeb
         MyBase.Render(output)
     End Sub
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        ' With the default values this builds 'height=100;width=100;left=100;top=100;', quotes
+        ' With the default values this builds 'height=100,width=100,left=100,top=100', quotes
         ' included, as the third window.open argument.
-        Dim s1 As String = "'height=" & WHeight.ToString & ";width=" & WWidth.ToString & ";left=" & WLeft.ToString & ";top=" & WTop.ToString & ";'"
+        Dim s1 As String = "'height=" & WHeight.ToString & ",width=" & WWidth.ToString & ",left=" & WLeft.ToString & ",top=" & WTop.ToString & "'"
         MyBase.OnClick(e)
         ' Nothing also compares equal to "" in Visual Basic, so a null or empty NavigateUrl writes
         ' no script, but Click handlers have already run.

@@ -127,7 +127,7 @@ namespace 发送广播
 			int intPort = 8080;
 			int intReceivePort = 3128;
 
-			IPAddress ipaddress = IPAddress.Parse("203.0.113.81");
+			IPAddress ipaddress = IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings["Address"]);
 			IPEndPoint iep1 = new IPEndPoint(ipaddress, intPort);
 			IPEndPoint iep2 = new IPEndPoint(ipaddress, intReceivePort);
 
