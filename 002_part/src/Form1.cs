@@ -131,18 +131,19 @@ namespace 发送广播
 			IPEndPoint iep1 = new IPEndPoint(ipaddress, intPort);
 			IPEndPoint iep2 = new IPEndPoint(ipaddress, intReceivePort);
 
-			// Binds the receiving socket to local port 3128 on this address; the constructor
-			// throws if the address is not local or the port is in use, and that throw happens
-			// before the try block.
-			UdpClient udpc = new UdpClient(iep2);
-			UdpClient udpsend = new UdpClient(iep1);
+			UdpClient udpc = null;
+			UdpClient udpsend = null;
 
 			try
 			{
-				// ASCII encoding turns every non-ASCII character into '?', so Chinese text does
-				// not arrive as typed. The 201-byte buffer is replaced here, so it places no limit
-				// on length.
-				sendBytes = Encoding.ASCII.GetBytes(TextBox1.Text.ToUpper());
+				// Binds the receiving socket to local port 3128 on this address; the constructor
+				// throws if the address is not local or the port is in use, and the catch below reports it.
+				udpc = new UdpClient(iep2);
+				udpsend = new UdpClient(iep1);
+
+				// UTF-8 keeps Chinese text as typed. The 201-byte buffer is replaced here, so it
+				// places no limit on length.
+				sendBytes = Encoding.UTF8.GetBytes(TextBox1.Text.ToUpper());
 
 				// Sends to iep2, the port this form itself listens on.
 				udpsend.Send(sendBytes, sendBytes.Length, iep2);
@@ -162,8 +163,8 @@ namespace 发送广播
 			}
 
 			// Both sockets are released even after a failure caught above.
-			udpsend.Close();
-			udpc.Close();
+			udpsend?.Close();
+			udpc?.Close();
 		}
 	}
 }
