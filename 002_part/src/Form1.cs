@@ -137,7 +137,8 @@ namespace 发送广播
 			try
 			{
 				// Binds the receiving socket to local port 3128 on this address; the constructor
-				// throws if the address is not local or the port is in use, and the catch below reports it.
+				// throws if the address is not local or the port is in use, and the catch below
+				// reports it.
 				udpc = new UdpClient(iep2);
 				udpsend = new UdpClient(iep1);
 
@@ -162,7 +163,7 @@ namespace 发送广播
 				ProjectData.ClearProjectError();
 			}
 
-			// Both sockets are released even after a failure caught above.
+			// The sockets that were opened are released, even after a failure caught above.
 			udpsend?.Close();
 			udpc?.Close();
 		}
