@@ -8,7 +8,6 @@ using System.Runtime.CompilerServices;
 using System.Text;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace 发送广播
 {
@@ -155,12 +154,9 @@ namespace 发送广播
 				Interaction.MsgBox("发送成功！消息：\r\n" + TextBox1.Text, MsgBoxStyle.OkOnly, null);
 
 			}
-			catch(Exception ex)
+			catch(Exception)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception exception = ex;
 				Interaction.MsgBox("发送错误!", MsgBoxStyle.OkOnly, null);
-				ProjectData.ClearProjectError();
 			}
 
 			// The sockets that were opened are released, even after a failure caught above.
