@@ -48,13 +48,7 @@ namespace 发送广播
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_TextBox1 != null)
-				{
-				}
 				_TextBox1 = value;
-				if (_TextBox1 != null)
-				{
-				}
 			}
 		}
 
