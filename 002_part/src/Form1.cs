@@ -86,7 +86,7 @@ namespace 发送广播
 			TextBox1 = new TextBox();
 			Button1 = new Button();
 			SuspendLayout();
-			//'TextBox1
+			//TextBox1
 			//
 			TextBox1.AutoSize = false;
 			TextBox1.Location = new Point(16, 8);
