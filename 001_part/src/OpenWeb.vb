@@ -82,7 +82,7 @@ Public Class OpenWeb
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
         ' With the default values this builds 'height=100,width=100,left=100,top=100', quotes
         ' included, as the third window.open argument.
-        Dim s1 As String = "'height=" & WHeight.ToString & ",width=" & WWidth.ToString & ",left=" & WLeft.ToString & ",top=" & WTop.ToString & "'"
+        Dim features As String = "'height=" & WHeight.ToString & ",width=" & WWidth.ToString & ",left=" & WLeft.ToString & ",top=" & WTop.ToString & "'"
         MyBase.OnClick(e)
         ' Nothing also compares equal to "" in Visual Basic, so a null or empty NavigateUrl writes
         ' no script, but Click handlers have already run.
@@ -90,7 +90,7 @@ Public Class OpenWeb
         Dim s As String = ""
         s &= "<script language=javascript>"
         s &= "window.open('" & NavigateUrl & "','',"
-        s &= s1 & ");"
+        s &= features & ");"
         s &= "</script>"
         ' The script is written straight into the postback response, so the window opens only
         ' after the click has posted back and the page reloads.
